@@ -1,0 +1,16 @@
+<Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "16.0.0.0")>
+Friend NotInheritable Class Settings
+	Inherits Global.System.Configuration.ApplicationSettingsBase
+
+	Public Sub New()
+	End Sub
+
+	Private Shared defaultInstance As Settings = CType(Global.System.Configuration.SettingsBase.Synchronized(New Settings()), Settings)
+
+	Public Shared ReadOnly Property [Default]() As Settings
+		Get
+			Dim instance As Settings = defaultInstance
+			Return instance
+		End Get
+	End Property
+End Class
