@@ -182,7 +182,7 @@ Partial Friend NotInheritable Class StringResolver
 				key = key Xor (-1676030882 - seed + mix)
 				' Cleared so the constructor's contribution is folded into the key only once.
 				seedKey = 0
-				Dim ticks As Long = Clock.GetTimestamp()
+				Dim ticks As Long = Stopwatch.GetTimestamp()
 				key = key Xor CInt(CUInt(ticks))
 				key = key Xor (-578904456 Xor seed Xor mix)
 				key = key Xor (-1241770678 - seed + mix)
