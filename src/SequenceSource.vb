@@ -1,13 +1,13 @@
 Namespace p
 	''' <summary>
 	''' Iterator over the four bytes of Seed, low byte first. The state starts at -2 (not yet
-	''' enumerated); GetEnumerator moves it to 0, each HasNext to the next byte, and Release to -1.
+	''' enumerated); GetEnumerator moves it to 0, each MoveNext to the next byte, and Dispose to -1.
 	''' </summary>
 	Friend NotInheritable Class SequenceSource
-		Implements Sequence(Of Integer), Cursor(Of Integer)
+		Implements IEnumerable(Of Integer), IEnumerator(Of Integer)
 
 		Private state As Integer
-		Private current As Integer
+		Private currentValue As Integer
 
 		Public Property Seed As Integer
 
@@ -15,7 +15,7 @@ Namespace p
 			state = initialState
 		End Sub
 
-		Public Function GetEnumerator() As Cursor(Of Integer) Implements Sequence(Of Integer).GetEnumerator
+		Public Function GetEnumerator() As IEnumerator(Of Integer) Implements IEnumerable(Of Integer).GetEnumerator
 			If state = -2 Then
 				state = 0
 				Return Me
@@ -24,29 +24,37 @@ Namespace p
 			Return New SequenceSource(0) With {.Seed = Seed}
 		End Function
 
-		Public Function HasNext() As Boolean Implements ISequenceCursor.HasNext
+		Private Function GetUntypedEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+			Return GetEnumerator()
+		End Function
+
+		Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
 			If state < 0 OrElse state >= 4 Then
 				Return False
 			End If
 
-			current = (Seed >> (state << 3)) And &HFF
+			currentValue = (Seed >> (state << 3)) And &HFF
 			state += 1
 			Return True
 		End Function
 
-		Public Function GetValue() As Integer Implements Cursor(Of Integer).GetValue
-			Return current
-		End Function
+		Public ReadOnly Property Current As Integer Implements IEnumerator(Of Integer).Current
+			Get
+				Return currentValue
+			End Get
+		End Property
 
-		Public Function GetCurrent() As Object Implements ISequenceCursor.GetCurrent
-			Return current
-		End Function
+		Private ReadOnly Property UntypedCurrent As Object Implements IEnumerator.Current
+			Get
+				Return currentValue
+			End Get
+		End Property
 
-		Public Sub Reset() Implements ISequenceCursor.Reset
+		Public Sub Reset() Implements IEnumerator.Reset
 			state = 0
 		End Sub
 
-		Public Sub Release() Implements IReleasable.Release
+		Public Sub Dispose() Implements IDisposable.Dispose
 			state = -1
 		End Sub
 	End Class

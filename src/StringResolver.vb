@@ -190,18 +190,18 @@ Partial Friend NotInheritable Class StringResolver
 				Dim stepValue As Integer = (-1596524535 Xor seed) - mix
 				Dim mixed As Integer = startKey
 				Dim sequenceSeed As Integer = mixed
-				Dim cursor As Cursor(Of Integer) = DirectCast(New p.SequenceSource(1605449836 - seed + mix) With {.Seed = sequenceSeed}, Sequence(Of Integer)).GetEnumerator()
+				Dim cursor As IEnumerator(Of Integer) = New p.SequenceSource(1605449836 - seed + mix) With {.Seed = sequenceSeed}.GetEnumerator()
 
 				Try
-					While DirectCast(cursor, ISequenceCursor).HasNext()
-						Dim item As Integer = cursor.GetValue()
+					While cursor.MoveNext()
+						Dim item As Integer = cursor.Current
 						mixed = mixed Xor (item - stepValue)
 						stepValue -= (mixed + 3) >> 8
 					End While
 				Finally
 					' The cursor is released even if enumeration throws.
 					If cursor IsNot Nothing Then
-						cursor.Release()
+						cursor.Dispose()
 					End If
 				End Try
 
