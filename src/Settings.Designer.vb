@@ -9,8 +9,7 @@ Friend NotInheritable Class Settings
 
 	Public Shared ReadOnly Property [Default]() As Settings
 		Get
-			Dim instance As Settings = defaultInstance
-			Return instance
+			Return defaultInstance
 		End Get
 	End Property
 End Class

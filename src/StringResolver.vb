@@ -109,7 +109,6 @@ Partial Friend NotInheritable Class StringResolver
 				Dim executingAssembly As [Assembly] = [Assembly].GetExecutingAssembly()
 				Dim callingAssembly As [Assembly] = [Assembly].GetCallingAssembly()
 				state = state Or (seed Xor -1597084932 Xor mix)
-				Dim resourceAssembly As [Assembly] = executingAssembly
 				builder = New StringBuilder()
 				work = -1068308589 + seed - mix
 				builder.Append(ChrW((work >> 16) And &HFFFF)).Append(ChrW(work And &HFFFF))
@@ -121,7 +120,7 @@ Partial Friend NotInheritable Class StringResolver
 				builder.Append(ChrW(work And &HFFFF)).Append(ChrW((work >> 16) And &HFFFF))
 				work = (-1596909468 Xor seed) - mix
 				builder.Append(ChrW(work And &HFFFF))
-				Dim resourceStream As Stream = resourceAssembly.GetManifestResourceStream(builder.ToString())
+				Dim resourceStream As Stream = executingAssembly.GetManifestResourceStream(builder.ToString())
 				depth = 2
 				trace = New StackTrace(depth, False)
 				state = state Xor ((1605456308 - seed + mix) Or depth)
@@ -171,7 +170,7 @@ Partial Friend NotInheritable Class StringResolver
 				If length = 0 Then
 					keyLength = CShort(blob.ReadInt16() Xor CShort(-((seed Xor -1596906057) - mix) - 3))
 				Else
-					sharedKey = blob.ReadBytes(CInt(length))
+					sharedKey = blob.ReadBytes(length)
 				End If
 
 				' The token is taken from this assembly, not from the real caller.
@@ -186,11 +185,9 @@ Partial Friend NotInheritable Class StringResolver
 				key = key Xor CInt(CUInt(ticks))
 				key = key Xor (-578904456 Xor seed Xor mix)
 				key = key Xor (-1241770678 - seed + mix)
-				Dim startKey As Integer = key
 				Dim stepValue As Integer = (-1596524535 Xor seed) - mix
-				Dim mixed As Integer = startKey
-				Dim sequenceSeed As Integer = mixed
-				Dim cursor As IEnumerator(Of Integer) = New p.SequenceSource(1605449836 - seed + mix) With {.Seed = sequenceSeed}.GetEnumerator()
+				Dim mixed As Integer = key
+				Dim cursor As IEnumerator(Of Integer) = New p.SequenceSource(1605449836 - seed + mix) With {.Seed = mixed}.GetEnumerator()
 
 				Try
 					While cursor.MoveNext()
@@ -205,8 +202,7 @@ Partial Friend NotInheritable Class StringResolver
 					End If
 				End Try
 
-				Dim finalValue As Integer = mixed
-				Dim product As Integer = (finalValue + (-643619170 + seed - mix)) Xor ((171947187 - seed) Xor mix)
+				Dim product As Integer = (mixed + (-643619170 + seed - mix)) Xor ((171947187 - seed) Xor mix)
 				key = key Xor (-((seed Xor 90353258) + mix) - 3)
 				Dim remainder As Integer = ((1596535507 Xor seed) + mix) * product Mod (-862956179 - seed - mix)
 				key = remainder + key
@@ -232,7 +228,7 @@ Partial Friend NotInheritable Class StringResolver
 			Dim offset As Integer = id Xor (-753987503 - seed - mix) Xor key
 			offset = offset Xor ((-1027491803 + seed) Xor mix)
 			' The position is set before every read, because all later reads continue from it.
-			blob.GetStream().Position = CLng(offset)
+			blob.GetStream().Position = offset
 			Dim blockKey As Byte()
 
 			If sharedKey IsNot Nothing Then
@@ -251,7 +247,7 @@ Partial Friend NotInheritable Class StringResolver
 				If blockLength = 0 Then
 					blockKey = Nothing
 				Else
-					blockKey = blob.ReadBytes(CInt(blockLength))
+					blockKey = blob.ReadBytes(blockLength)
 
 					For i As Integer = 0 To blockKey.Length - 1
 						' Key byte i is XORed with byte (i And 3) of streamKey, low byte first.
@@ -285,13 +281,11 @@ Partial Friend NotInheritable Class StringResolver
 			Dim isCompressed As Boolean = (header And (183043968 - seed - mix)) <> 0
 			Dim isVolatile As Boolean = (header And ((-2142320750 + seed) Xor mix)) <> 0
 			header = header And ((seed Xor 1328088961) + mix)
-			Dim savedKey As Byte() = blockKey
 			Dim data As Byte() = blob.ReadBytes(header)
-			Dim decodeKey As Byte() = savedKey
-			Dim keyByte As Byte = decodeKey(1)
+			Dim keyByte As Byte = blockKey(1)
 			Dim dataLength As Integer = data.Length
 			Dim previous As Byte = CByte(((dataLength + 11) Xor (7 + keyByte)) And &HFF)
-			Dim generator As UInteger = (CUInt(decodeKey(0)) Or (CUInt(decodeKey(2)) << 8)) + (CUInt(previous) << 3)
+			Dim generator As UInteger = (CUInt(blockKey(0)) Or (CUInt(blockKey(2)) << 8)) + (CUInt(previous) << 3)
 			Dim noise As UShort = 0
 			Dim index As Integer = 0
 
